@@ -9,16 +9,8 @@ Public Class WSQImageLibraryNativeMethods
 
     ''' <summary>
     ''' These declarations must match the DLL exports: Cdecl calling convention and strings
-    ''' marshaled as ANSI.
+    ''' marshaled as ANSI. _CreateBMPFromFile and _SaveBMPToFile are Form1's.
     ''' </summary>
-    <DllImport("WSQ_library.dll", EntryPoint:="_CreateBMPFromFile", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)> _
-    Private Shared Function _CreateBMPFromFile(ByVal lpszFileName As String) As IntPtr
-    End Function
-
-    <DllImport("WSQ_library.dll", EntryPoint:="_SaveBMPToFile", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)> _
-    Private Shared Function _SaveBMPToFile(ByVal hBitmap As IntPtr, ByVal lpszFileName As String, ByVal ifiletype As Short) As Short
-    End Function
-
     <DllImport("WSQ_library.dll", EntryPoint:="_WSQ_decode_stream", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)> _
     Private Shared Function _WSQ_decode_stream(ByVal input_data_stream() As Byte, ByVal length As Integer, ByRef output_data_stream As IntPtr, ByRef width As Integer, ByRef height As Integer, ByRef ppi As Integer, <Out()> ByRef comment_text As String) As Short
     End Function
@@ -37,11 +29,11 @@ Public Class WSQImageLibraryNativeMethods
 #End Region
 
     Public Function CreateBMPFromFile(ByVal lpszFileName As String) As IntPtr
-        Return _CreateBMPFromFile(lpszFileName)
+        Return Form1._CreateBMPFromFile(lpszFileName)
     End Function
 
     Public Function SaveBMPToFile(ByVal hBitmap As IntPtr, ByVal lpszFileName As String, ByVal ifiletype As Short) As Short
-        Return _SaveBMPToFile(hBitmap, lpszFileName, ifiletype)
+        Return Form1._SaveBMPToFile(hBitmap, lpszFileName, ifiletype)
     End Function
 
     ''' <summary>
