@@ -101,13 +101,18 @@ static unsigned char *bitmap_to_bgra(void *bitmap, int *w, int *h)
     return bgra;
 }
 
-static unsigned char *gray_to_bgra(const unsigned char *gray, int w, int h)
+/* The decoded image as 32-bit BGRA pixels, or NULL when the bytes are not the stand-in's WSQ. */
+static unsigned char *wsq_to_bgra(const unsigned char *bytes, int len, int *w, int *h, int *ppi, char **comment)
 {
-    unsigned char *bgra = malloc((size_t)w * h * 4);
-    for (size_t i = 0; i < (size_t)w * h; i++) {
+    unsigned char *gray = wsq_decode(bytes, len, w, h, ppi, comment), *bgra;
+    if (!gray)
+        return NULL;
+    bgra = malloc((size_t)*w * *h * 4);
+    for (size_t i = 0; i < (size_t)*w * *h; i++) {
         bgra[4 * i] = bgra[4 * i + 1] = bgra[4 * i + 2] = gray[i];
         bgra[4 * i + 3] = 255;
     }
+    free(gray);
     return bgra;
 }
 
@@ -146,12 +151,10 @@ void *_CreateBMPFromWSQByteArray(const unsigned char *bytes, int len)
 {
     int w, h, ppi;
     char *comment = NULL;
-    unsigned char *gray = wsq_decode(bytes, len, &w, &h, &ppi, &comment), *bgra;
-    if (!gray)
+    unsigned char *bgra = wsq_to_bgra(bytes, len, &w, &h, &ppi, &comment);
+    if (!bgra)
         return NULL;
-    bgra = gray_to_bgra(gray, w, h);
     void *bitmap = bitmap_from_bgra(bgra, w, h);
-    free(gray);
     free(bgra);
     free(comment);
     return bitmap;
@@ -200,12 +203,8 @@ short _SaveWSQByteArrayToImageFile(const unsigned char *bytes, int len, const ch
 {
     int w, h, ppi;
     char *comment = NULL;
-    unsigned char *gray = wsq_decode(bytes, len, &w, &h, &ppi, &comment), *bgra;
-    if (!gray)
-        return 0;
-    bgra = gray_to_bgra(gray, w, h);
+    unsigned char *bgra = wsq_to_bgra(bytes, len, &w, &h, &ppi, &comment);
     short written = save_bgra(bgra, w, h, ppi, comment, file, type);
-    free(gray);
     free(bgra);
     free(comment);
     return written;
