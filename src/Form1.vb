@@ -40,6 +40,13 @@ Public Class Form1
     <DllImport("WSQ_library.dll", EntryPoint:="_UnlockWSQLibrary", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)> _
     Public Shared Function _UnlockWSQLibrary(ByVal lpszAuthorizationCode As String) As Short
     End Function
+
+    ''' <summary>
+    ''' Releases an HBITMAP once it has been copied or handed to the library.
+    ''' </summary>
+    <DllImport("gdi32.dll")> _
+    Public Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
+    End Function
 #End Region
 
     Dim hbitmap As IntPtr
@@ -130,7 +137,10 @@ Public Class Form1
 
         hbitmap = WSQ_library_native_methods.CreateBMPFromFile(OpenFileDialog1.FileName)
 
+        Dim shownImage As Image = OutputPicture.Image
         OutputPicture.Image = Image.FromHbitmap(hbitmap)
+        DeleteObject(hbitmap)
+        If shownImage IsNot Nothing Then shownImage.Dispose()
         ButtonSave.Enabled = True
 
     End Sub
@@ -165,6 +175,8 @@ Public Class Form1
         hTempBitmap = tempBitMap.GetHbitmap()
 
         iRes = WSQ_library_native_methods.SaveBMPToFile(hTempBitmap, SaveFileDialog1.FileName, SaveFileDialog1.FilterIndex)
+        DeleteObject(hTempBitmap)
+        tempBitMap.Dispose()
 
 
     End Sub
@@ -196,6 +208,10 @@ Public Class Form1
         ' Integer.MaxValue bytes raises an OverflowException.
         input_data_stream = br.ReadBytes(len)
 
+        br.Close()
+
+        fstream.Close()
+
         ' The pixel buffer, size, ppi and comment filled here are what ButtonStreamToWSQ
         ' re-encodes. The pixels are indexed as one byte each, row by row.
         WSQ_library_native_methods.WSQ_decode_stream(input_data_stream, len, output_data_stream, pwidth, pheight, ppi, comment_text)
@@ -207,15 +223,15 @@ Public Class Form1
         ' buffer.
         hbitmap = WSQ_library_native_methods.CreateBMPFromWSQByteArray(input_data_stream, len)
 
+        Dim shownImage As Image = OutputPicture.Image
         OutputPicture.Image = Image.FromHbitmap(hbitmap)
+        DeleteObject(hbitmap)
+        If shownImage IsNot Nothing Then shownImage.Dispose()
 
-        WSQ_library_native_methods.SaveWSQByteArrayToImageFile(input_data_stream, len, "D:\\Databases\\output.jpg", 5)
+        ' The JPEG copy is written beside the chosen WSQ file.
+        WSQ_library_native_methods.SaveWSQByteArrayToImageFile(input_data_stream, len, System.IO.Path.Combine(System.IO.Path.GetDirectoryName(openFile2.FileName), "output.jpg"), 5)
 
         MsgBox("WSQ file was loaded into memory stream and decompressed into another memory stream." & ControlChars.CrLf & "Now please press button ""stream -> WSQ"" to compress memory stream and save it to file." & ControlChars.CrLf & "WSQ compressed byte array was converted to HBITMAP for showing on screen.")
-
-        br.Close()
-
-        fstream.Close()
 
         ' Encoding needs the buffers filled above, so the button is only enabled after a decode.
         ButtonStreamToWSQ.Enabled = True
