@@ -216,9 +216,6 @@ Public Class Form1
         ' re-encodes. The pixels are indexed as one byte each, row by row.
         WSQ_library_native_methods.WSQ_decode_stream(input_data_stream, len, output_data_stream, pwidth, pheight, ppi, comment_text)
 
-        Dim pixel_length As Integer
-        pixel_length = pheight * pwidth
-
         ' The on-screen image is built from the compressed bytes, not from the decoded pixel
         ' buffer.
         hbitmap = WSQ_library_native_methods.CreateBMPFromWSQByteArray(input_data_stream, len)
