@@ -296,7 +296,7 @@ Public Class Form1
 
         newfstream.Close()
 
-        MsgBox("Memory stream was compressed into another memory stream and saved to WSQ file." & Chr(13) & Chr(10) & "Now please press button ""Open"", select the saved file, open it and have a look at the" & Chr(13) & Chr(10) & "results of memory stream processing. The processed image is mirrored/flipped" & Chr(13) & Chr(10) & "(UP<->DOWN and LEFT<->RIGHT).")
+        MsgBox("Memory stream was compressed into another memory stream and saved to WSQ file." & ControlChars.CrLf & "Now please press button ""Open"", select the saved file, open it and have a look at the" & ControlChars.CrLf & "results of memory stream processing. The processed image is mirrored/flipped" & ControlChars.CrLf & "(UP<->DOWN and LEFT<->RIGHT).")
 
     End Sub
 
