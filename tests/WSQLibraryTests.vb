@@ -1,5 +1,5 @@
 ''' <summary>
-''' The jobs of Form1, through WSQImageLibraryNativeMethods and Form1's own declarations as the
+''' What Form1's buttons do, through WSQImageLibraryNativeMethods and Form1's own declarations as the
 ''' window calls them, on the WSQ_library.dll that lies on LD_LIBRARY_PATH.
 ''' </summary>
 Public Class WSQLibraryTests
